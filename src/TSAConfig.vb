@@ -122,7 +122,7 @@ Public Class TSAConfig
             If IO.File.Exists(TextBox1.Text) Then
                 ' Derives the folder with its trailing backslash, e.g. "C:\certs\tsa.pfx" gives
                 ' "tsa.pfx" and "C:\certs\".
-                tmpPFXFile = Split(TextBox1.Text, "\")(UBound(Split(TextBox1.Text, "\")))
+                tmpPFXFile = IO.Path.GetFileName(TextBox1.Text)
                 LastPFXPath = Strings.Left(TextBox1.Text, Len(TextBox1.Text) - Len(tmpPFXFile))
                 My.Settings.LastPFXPath = LastPFXPath
                 My.Settings.Save()
@@ -335,7 +335,7 @@ Public Class TSAConfig
         End If
 
         If PFXFile <> "" Then
-            tmpPFXFile = Split(PFXFile, "\")(UBound(Split(PFXFile, "\")))
+            tmpPFXFile = IO.Path.GetFileName(PFXFile)
             LastPFXPath = Strings.Left(PFXFile, Len(PFXFile) - Len(tmpPFXFile))
             My.Settings.LastPFXPath = LastPFXPath
             My.Settings.Save()
