@@ -189,9 +189,9 @@ Public Class SettingsWindowTests
         Dim window = OpenWindow()
         window.TabControl1.SelectedIndex = 1
         Dim service As New ServiceController("SelravioWorkflowEngine")
-        service.Start()
+        ConsoleOutput(AddressOf service.Start)
         Assert.Equal("SelravioWorkflowEngine: Stopped" & vbLf & "SelravioWorkflowEngine: Running" & vbLf, ConsoleOutput(AddressOf window.Button3.PerformClick).Replace(vbCr, ""))
-        service.Stop()
+        ConsoleOutput(AddressOf service.Stop)
         Assert.Equal("SelravioWorkflowEngine: Running", ConsoleOutput(AddressOf window.Button3.PerformClick).Trim())
         Assert.Equal(ServiceControllerStatus.Running, service.Status)
     End Sub

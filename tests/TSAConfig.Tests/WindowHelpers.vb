@@ -35,8 +35,7 @@ Module WindowHelpers
     End Function
 
     ''' <summary>
-    ''' Runs answer on the dialog that the action opens, once it is shown, and closes the windows
-    ''' that the action left open apart from window itself.
+    ''' Runs the action, and answer on the dialog that the action opens once it is shown.
     ''' </summary>
     Public Sub WithDialog(ByVal window As Form, ByVal action As Action, ByVal answer As Action(Of Form))
         Dim timer As New Timer With {.Interval = 300}
