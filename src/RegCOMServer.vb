@@ -201,8 +201,9 @@ Imports System.IO
                 DllRegAdress = GetProcAddress(lHandle, "DllUnregisterServer") ' gets the address of the DllUnRegisterServer function contained in the .ocx file.
             End If
 
-            ' The export is called through CallWindowProc, and a result of 0 counts as success.
-            If CallWindowProc(DllRegAdress, 0, 0, 0, 0) = 0 Then
+            ' The export is called through CallWindowProc, and a result of 0 counts as success. A
+            ' library that does not load, or lacks the export, gives address 0 and counts as failure.
+            If DllRegAdress <> 0 AndAlso CallWindowProc(DllRegAdress, 0, 0, 0, 0) = 0 Then
                 ' Registration was successful.
                 FinalAnswer = True
             Else
