@@ -322,8 +322,8 @@ Public Class TSAConfig
         End If
         OpenFileDialog1.DefaultExt = "pfx"
         ' The dialog result is not read. On cancel FileName stays "*.pfx", which File.Exists
-        ' rejects, so PFXFile becomes "" and the else branch below writes store mode to the
-        ' registry.
+        ' rejects, so PFXFile becomes "" and the else branch below goes back to store mode, in the
+        ' registry and in the checkbox.
         OpenFileDialog1.ShowDialog()
 
         PFXFile = OpenFileDialog1.FileName
@@ -359,6 +359,7 @@ Public Class TSAConfig
             RegistryValueHKLM_and_HKCU("Software\Selravio\TSA", "PFX_Serial", True) = PFX_Cert_Serial
         Else
             RegistryValueHKLM_and_HKCU("Software\Selravio\TSA", "UseCertfromStore", True) = 1
+            tsa1.Checked = True
         End If
         Err.Clear()
     End Sub

@@ -118,6 +118,8 @@ Public Class SettingsWindowTests
         window.tsa1.Checked = False
         WithDialog(window, AddressOf window.Button1.PerformClick, Sub(dialog) FindControl(Of Button)(dialog, "Cancel").PerformClick())
         Assert.Equal("1", MachineValue(TSAKey, "UseCertfromStore"))
+        Assert.True(window.tsa1.Checked)
+        Assert.False(window.Button1.Enabled)
         Assert.Null(MachineValue(TSAKey, "PFX_Path"))
     End Sub
 
