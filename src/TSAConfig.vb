@@ -457,9 +457,10 @@ Public Class TSAConfig
                 End If
             End If
 
-            ' Stored with backslashes; forward slashes typed by the user are converted.
-            root.Text = Trim(Replace(root.Text, "/", "\"))
-            RegistryValueHKLM_and_HKCU("Software\Selravio\WebServer", "RootPath", True) = root.Text
+            ' Stored with backslashes; forward slashes typed by the user are converted. Spaces are
+            ' trimmed only from the stored value, so a path with a space can be typed.
+            root.Text = Replace(root.Text, "/", "\")
+            RegistryValueHKLM_and_HKCU("Software\Selravio\WebServer", "RootPath", True) = Trim(root.Text)
 
             LockChanged = False
         End If
@@ -482,9 +483,10 @@ Public Class TSAConfig
 
         If LockChanged = False And Trim(Replace(virtual.Text, "/", "\")) <> "" Then
             LockChanged = True
-            ' Saved with backslashes; Load turns them back into forward slashes for display.
-            virtual.Text = Trim(Replace(virtual.Text, "/", "\"))
-            RegistryValueHKLM_and_HKCU("Software\Selravio\WebServer", "VirtualPath", True) = virtual.Text
+            ' Saved with backslashes; Load turns them back into forward slashes for display. As
+            ' for the root folder, spaces are trimmed only from the stored value.
+            virtual.Text = Replace(virtual.Text, "/", "\")
+            RegistryValueHKLM_and_HKCU("Software\Selravio\WebServer", "VirtualPath", True) = Trim(virtual.Text)
             LockChanged = False
         End If
 

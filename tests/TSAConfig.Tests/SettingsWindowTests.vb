@@ -137,6 +137,12 @@ Public Class SettingsWindowTests
         Assert.Equal("\tsa", MachineValue(WebServerKey, "VirtualPath"))
         Assert.Equal("1", MachineValue(WebServerKey, "LocalHostOnly"))
         Assert.Equal("1", MachineValue(WebServerKey, "EnableSSL"))
+        window.root.Text = "C:/Program "
+        window.root.AppendText("Files")
+        window.virtual.Text = "/my "
+        window.virtual.AppendText("app")
+        Assert.Equal("C:\Program Files", MachineValue(WebServerKey, "RootPath"))
+        Assert.Equal("\my app", MachineValue(WebServerKey, "VirtualPath"))
     End Sub
 
     <Fact>
