@@ -129,7 +129,7 @@ Public Class TSAConfig
 
             End If
         End If
-        My.Settings.LastPFXPath = LastPFXPath
+        If LastPFXPath <> "" Then My.Settings.LastPFXPath = LastPFXPath
         My.Settings.Save()
         ' Any value but "0" selects store mode, including a missing value, which leaves
         ' UseCertfromStore as "".
