@@ -48,6 +48,7 @@ Module service
             Else
                 s.Start()
             End If
+            s.Dispose()
         End If
         Err.Clear()
     End Sub

@@ -10,6 +10,7 @@ Namespace System.ServiceProcess
     End Enum
 
     Public Class ServiceController
+        Inherits ComponentModel.Component
         Private Shared ReadOnly Statuses As New Dictionary(Of String, ServiceControllerStatus)
         Private ReadOnly ServiceName As String
 
