@@ -146,12 +146,13 @@ Imports System.IO
 
     ''' <summary>
     ''' Calls OaEnablePerUserTLibRegistration in oleaut32.dll and returns True when its result
-    ''' equals 0.
+    ''' equals 0, and False when the library or the export is not found.
     ''' </summary>
     Public Function OaEnablePerUserRegistration() As Boolean
         On Error Resume Next
         Dim ADll As String = "oleaut32.dll"
-        Return CBool(QuickInvoke(ADll, "OaEnablePerUserTLibRegistration", GetType(OaEnablePerUserTLibRegistration)) = 0)
+        Dim FinalAnswer As Object = QuickInvoke(ADll, "OaEnablePerUserTLibRegistration", GetType(OaEnablePerUserTLibRegistration))
+        Return FinalAnswer IsNot Nothing AndAlso CBool(FinalAnswer = 0)
     End Function
 
     ''' <summary>
