@@ -117,7 +117,7 @@ Public Class TSAConfig
         ' A missing key makes OpenSubKey return Nothing, so GetValue raises and UseCertfromStore
         ' stays "".
         UseCertfromStore = My.Computer.Registry.LocalMachine.OpenSubKey("Software\Selravio\TSA", False).GetValue("UseCertfromStore")
-        TextBox1.Text = CType(My.Computer.Registry.LocalMachine.OpenSubKey("Software\Selravio\TSA", True).GetValue("PFX_Path"), String)
+        TextBox1.Text = My.Computer.Registry.LocalMachine.OpenSubKey("Software\Selravio\TSA", True).GetValue("PFX_Path")
         If TextBox1.Text <> "" Then
             If IO.File.Exists(TextBox1.Text) Then
                 ' Derives the folder with its trailing backslash, e.g. "C:\certs\tsa.pfx" gives
@@ -141,9 +141,9 @@ Public Class TSAConfig
         Else
             tsa1.Checked = True
         End If
-        tsa1.Capture = Translate(CType(tsa1.Capture, String))
-        Button1.Capture = Translate(CType(Button1.Capture, String))
-        Me.Capture = Translate(CType(Me.Capture, String))
+        tsa1.Capture = Translate(tsa1.Capture)
+        Button1.Capture = Translate(Button1.Capture)
+        Me.Capture = Translate(Me.Capture)
         If My.Settings.LastPFXPath <> "" Then
             If IO.Directory.Exists(My.Settings.LastPFXPath) Then
                 LastPFXPath = My.Settings.LastPFXPath
@@ -625,7 +625,7 @@ Public Class TSAConfig
 
         ' From 25 licences upward the title shows "OK" instead of the number; for example, 3 shows
         ' "Licenses: 3".
-        If CType(tmpVal, Integer) < CType(25, Integer) Then
+        If tmpVal < 25 Then
             Me.Text = Translate("Selravio TSA Config") & " " & Translate("Licenses:") & " " & tmpVal
         Else
             Me.Text = Translate("Selravio TSA Config") & " " & Translate("Licenses:") & " " & "OK"
