@@ -52,7 +52,7 @@ Imports System.IO
             If EventID = 9002 Then DoIt = True
             If EventID = 5050 Then DoIt = True
 
-            If DoIt Then PlainHelper.WriteEventLog(CType(System.Diagnostics.Process.GetCurrentProcess.Id, Integer) & ":" & System.Threading.Thread.CurrentThread.ManagedThreadId & ": " & Value, "Selravio", System.Diagnostics.EventLogEntryType.Information, EventID)
+            If DoIt Then PlainHelper.WriteEventLog(System.Diagnostics.Process.GetCurrentProcess.Id & ":" & System.Threading.Thread.CurrentThread.ManagedThreadId & ": " & Value, "Selravio", System.Diagnostics.EventLogEntryType.Information, EventID)
         End If
         Err.Clear()
     End Sub
@@ -110,7 +110,6 @@ Imports System.IO
     Public Shared Function Logge(ByVal was As String, Optional ByVal LogPath As String = "") As Boolean
         On Error Resume Next
         Dim File As String = ""
-        Dim FinalAnswer As Boolean = True
         Dim FullyLog As String = ""
         If LogPath <> "" Then
             If InStr(LogPath, "\") = 0 Then
@@ -132,9 +131,9 @@ Imports System.IO
             If Directory.Exists(LogPath) Then
                 If Right(LogPath, 1) <> "\" Then LogPath = LogPath & "\"
                 If Trim(File) = "" Then
-                    FullyLog = LogPath & CType(System.Diagnostics.Process.GetCurrentProcess.Id, Integer) & "_" & System.Threading.Thread.CurrentThread.ManagedThreadId & ".txt"
+                    FullyLog = LogPath & System.Diagnostics.Process.GetCurrentProcess.Id & "_" & System.Threading.Thread.CurrentThread.ManagedThreadId & ".txt"
                 Else
-                    FullyLog = LogPath & CType(System.Diagnostics.Process.GetCurrentProcess.Id, Integer) & "_" & System.Threading.Thread.CurrentThread.ManagedThreadId & "_" & File & ".txt"
+                    FullyLog = LogPath & System.Diagnostics.Process.GetCurrentProcess.Id & "_" & System.Threading.Thread.CurrentThread.ManagedThreadId & "_" & File & ".txt"
                 End If
 
                 ' Each entry ends with CRLF, so appended entries stay one per line.
@@ -143,13 +142,12 @@ Imports System.IO
             End If
         End If
         Err.Clear()
-        Return FinalAnswer
+        Return True
     End Function
     Public Shared ReadOnly Property RandomNumberFromTo(ByVal toVal As Integer) As Integer
         Get
             On Error Resume Next
-            Dim FinalAnswer As Integer = PlainHelper.RandomNumberFromTo(toVal)
-            Return FinalAnswer
+            Return PlainHelper.RandomNumberFromTo(toVal)
         End Get
     End Property
     Public Shared ReadOnly Property CoreCount() As Integer
