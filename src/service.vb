@@ -7,8 +7,8 @@ Module service
     ''' </summary>
     Public Sub RestartService(ByVal ServiceName As String)
         On Error Resume Next
-        Dim lNumwas As Int32 = 0
-        Dim lNumNow As Int32 = 0
+        Dim StopTry As Int32 = 0
+        Dim StartTry As Int32 = 0
         If Trim(ServiceName) <> "" Then
             Dim s As ServiceController = New ServiceController(ServiceName)
             s.Refresh()
@@ -28,11 +28,11 @@ Module service
                             ' Each wait polls up to 30 times about 1 second apart, so this can
                             ' block about 60 seconds. If Stopped is not seen in time, no start is
                             ' attempted.
-                            For lNumwas = 1 To 30
+                            For StopTry = 1 To 30
                                 s.Refresh()
                                 If s.Status = ServiceControllerStatus.Stopped Then
                                     s.Start()
-                                    For lNumNow = 1 To 30
+                                    For StartTry = 1 To 30
                                         s.Refresh()
                                         If s.Status = ServiceControllerStatus.Running Then Exit For
                                         System.Threading.Thread.Sleep(999)
