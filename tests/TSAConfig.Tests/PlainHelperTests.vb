@@ -3,7 +3,7 @@ Imports System.Threading
 Imports Microsoft.Win32
 
 ''' <summary>
-''' The public helpers of PlainHelperThreadSafe, grouped by job.
+''' The public helpers of PlainHelperThreadSafe, grouped by what they do.
 ''' </summary>
 Public Class PlainHelperTests
 

@@ -4,7 +4,7 @@ Imports System.ServiceProcess
 Imports System.Threading
 
 ''' <summary>
-''' The settings window's jobs, driven through its own controls on a registry emptied for each test.
+''' What the settings window does, driven through its own controls on a registry emptied for each test.
 ''' </summary>
 Public Class SettingsWindowTests
     Implements IDisposable
