@@ -129,8 +129,6 @@ Public Class TSAConfig
 
             End If
         End If
-        If LastPFXPath <> "" Then My.Settings.LastPFXPath = LastPFXPath
-        My.Settings.Save()
         ' Any value but "0" selects store mode, including a missing value, which leaves
         ' UseCertfromStore as "".
         If UseCertfromStore = "0" Then
